@@ -556,7 +556,7 @@ Public Class ChartClass
                 Dim timePrev As DateTime = DateTime.MaxValue
                 Dim tOADate As Double
 
-                Do While expectPt > 0 And fillPt > 0
+                Do While expectPt >= 0 And fillPt >= 0
                     ' find points that need filling in
                     If hist(expectPt).time < timePrev.Subtract(displaySpan) Then
                         ' put in the same x coordinate for every subset/plot

@@ -59,6 +59,10 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub Shutdown()
+        ' Application.Exit at the end raises Closing, which calls this again.
+        Static shutDown As Boolean
+        If shutDown Then Exit Sub
+        shutDown = True
         LogEntry("Shutting down...")
 
         ' Exceptions raised during the rest of shutdown are no longer logged by the handler.
@@ -316,6 +320,8 @@ Partial Public Class MainForm
         isAcceptableSize = isAcceptableSize And ypos + height >= 0 And ypos + height <= s.Bottom
 
         If isAcceptableSize Then
+            ' Mono applies CenterScreen after Load, which would move the window again.
+            Me.StartPosition = FormStartPosition.Manual
             Me.Size = New System.Drawing.Size(width, height)
             Me.DesktopLocation = New System.Drawing.Point(xpos, ypos)
         End If
@@ -494,7 +500,9 @@ Partial Public Class MainForm
         'If these threads are different, it returns true.
         If textBox.InvokeRequired Then
             settext = New SetTextCallback(AddressOf SetTBText)
-            Me.Invoke(settext, New Object() {textBox, text})
+            ' Invoked through the control that was checked: under Mono the form's own
+            ' InvokeRequired stays False until its Load has returned.
+            textBox.Invoke(settext, New Object() {textBox, text})
         Else
             textBox.Text = text
         End If
