@@ -74,7 +74,7 @@ Public Class FormsTests
     End Sub
 
     <Fact>
-    Public Sub SetupShowsTheStoredValuesAndStoresNothingOnCancel()
+    Public Sub SetupShowsTheStoredValuesTriesTheCommandsAndStoresNothingOnCancel()
         My.Settings.SensorType = CloudSensor.SensorType.CloudSensorII
         My.Settings.ChartTitle = "Roof"
         Using setup As New SetupForm
@@ -90,11 +90,18 @@ Public Class FormsTests
                 Assert.False(box.Enabled)
             Next
             setup.TBChartTitle.Text = "Dome"
+            setup.TBChartUpdateCmd.Text = "sh -c ""echo update >> tried.txt"""
+            setup.TBUnsafeCmd.Text = "sh -c ""echo unsafe >> tried.txt"""
+            setup.BtnTestChartUpdateCmd.PerformClick()
+            Assert.True(TestFolder.WaitFor(Function() Lines("tried.txt").Length = 1, 5))
+            setup.BtnTestUnsafeCmd.PerformClick()
+            Assert.True(TestFolder.WaitFor(Function() Lines("tried.txt").Length = 2, 5))
             setup.ButtonCancel.PerformClick()
             Assert.Equal(DialogResult.Cancel, setup.DialogResult)
         End Using
         Assert.Equal("Roof", My.Settings.ChartTitle)
         Assert.Equal(2, My.Settings.SensorType)
+        Assert.Equal("", My.Settings.UnsafeCmd)
     End Sub
 
     <Fact>

@@ -55,7 +55,8 @@ Public Class Api
         Dim chart As Pesgo = Pesgo.Charts(hObject)
         Dim d As DataGroup = chart.PeData
         For k As Integer = 0 To count - 1
-            Dim valueAt As Func(Of Integer, Object) = Function(s) values.GetValue(s * count + k)
+            Dim point As Integer = k
+            Dim valueAt As Func(Of Integer, Object) = Function(s) values.GetValue(s * count + point)
             Select Case id
                 Case 3659
                     d.Xii.Append(d.Subsets, d.Points, Function(s) CDbl(valueAt(s)))
@@ -133,7 +134,8 @@ Public Class Pesgo
         If plot.Width <= 0 OrElse plot.Height <= 0 OrElse maxX <= minX Then Return
         g.FillRectangle(Brushes.Gray, plot)
         Dim d As DataGroup = PeData
-        For s As Integer = 0 To d.Subsets - 1
+        For subset As Integer = 0 To d.Subsets - 1
+            Dim s As Integer = subset
             Dim shown As New List(Of Integer)
             For i As Integer = 0 To d.Points - 1
                 If d.Y(s, i) <> d.NullDataValue AndAlso d.Xii(s, i) >= minX AndAlso d.Xii(s, i) <= maxX Then shown.Add(i)
