@@ -87,7 +87,6 @@ Public Class CloudSensor
     Private WithEvents mTimer As New System.Windows.Forms.Timer
     Private mClarity As Object
     Private mSensorType As SensorType
-    Private mRunning As Boolean
     Private mTimedOut As Boolean
     Private mSky As ClaritySkyCond
     Private mParameters As SParameters
@@ -96,7 +95,7 @@ Public Class CloudSensor
 
     Public ReadOnly Property Running() As Boolean
         Get
-            Return mRunning
+            Return mClarity IsNot Nothing
         End Get
     End Property
 
@@ -142,14 +141,12 @@ Public Class CloudSensor
         mTimedOut = False
         mTimer.Interval = cPollSeconds * 1000
         mTimer.Start()
-        mRunning = True
         Return True
     End Function
 
     Public Sub Close()
         mTimer.Stop()
         mClarity = Nothing
-        mRunning = False
     End Sub
 
     Public Sub ClearHistory()
