@@ -762,11 +762,11 @@ Public Class ChartClass
                     ' The chart is rendered to a temporary bitmap and then re-saved as GIF,
                     ' whatever extension the configured name has.
                     mChart.PeFunction.Image.BitmapToFile(mChartPixelsX, mChartPixelsY, "__chart.bmp")
-                    Dim bmp As New Drawing.Bitmap("__chart.bmp")
-                    bmp.Save(mChartImageFilename, ImageFormat.Gif)
                     ' The bitmap keeps the temporary file open until it is disposed, so it has to
-                    ' be disposed before the delete.
-                    bmp.Dispose()
+                    ' be disposed before the delete, also when the save fails.
+                    Using bmp As New Drawing.Bitmap("__chart.bmp")
+                        bmp.Save(mChartImageFilename, ImageFormat.Gif)
+                    End Using
                     If IO.File.Exists("__chart.bmp") Then
                         IO.File.Delete("__chart.bmp")
                     End If
@@ -883,7 +883,8 @@ Public Class ChartClass
 
 
             '--put data all in the same time bin
-            timeNow(0) = Now.ToOADate()
+            ' With every graph option off there are no subsets and the arrays are empty.
+            If mNumSubsets > 0 Then timeNow(0) = Now.ToOADate()
             For i As Integer = 1 To mNumSubsets - 1
                 timeNow(i) = timeNow(0)
             Next
@@ -1000,7 +1001,7 @@ Public Class ChartClass
             ' A new event is placed at the current time, at a fixed Y of -5.
             mChart.PeAnnotation.Graph.X(0) = Now.ToOADate()
             mChart.PeAnnotation.Graph.Y(0) = -5
-            mChart.PeAnnotation.Graph.Type(0) = 0
+            mChart.PeAnnotation.Graph.Type(0) = marker
             mChart.PeAnnotation.Graph.Text(0) = text
             mChart.PeAnnotation.Graph.Color(0) = color
             RefreshChart()

@@ -46,12 +46,16 @@ Public Class SetupForm
 
     ' Selectively enables checkboxes depending on which sensor type is selected.
     Private Sub UpdateFormControls()
-        ' Disabling only greys out these checkboxes; their Checked state stays as loaded.
+        ' The save code relies on the boxes that Cloud Sensor I lacks being unchecked as well.
         If RBCloudSensor1.Checked Then    ' Cloud Sensor I only provides cloudiness, temp
             CBDewpoint.Enabled = False
             CBHumidity.Enabled = False
             CBWindSpeed.Enabled = False
             CBDaylight.Enabled = False
+            CBDewpoint.Checked = False
+            CBHumidity.Checked = False
+            CBWindSpeed.Checked = False
+            CBDaylight.Checked = False
         Else ' Cloud Sensor II provides all sensors
             CBDewpoint.Enabled = True
             CBHumidity.Enabled = True
@@ -140,7 +144,8 @@ Public Class SetupForm
     End Sub
     ''' <summary>
     ''' Switching sensors fires this handler on the button being cleared as well as the one being
-    ''' set, so UpdateFormControls may run twice. That is harmless because it only sets Enabled.
+    ''' set, so UpdateFormControls may run twice. That is harmless because it only sets Enabled,
+    ''' and for Cloud Sensor I unchecks the boxes it lacks.
     ''' </summary>
     Private Sub RBCloudSensor1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RBCloudSensor1.CheckedChanged
         ' sensor type selection is enough to allow change acceptance...
@@ -173,6 +178,9 @@ Public Class SetupForm
             TBChartHistoryLength.Focus()
             MsgBox("Please enter a valid integer for the chart history length in hours.")
         End Try
+    End Sub
+    Private Sub TBChartUpdateFreqMins_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TBChartUpdateFreqMins.TextChanged
+        ButtonOK.Enabled = True
     End Sub
     Private Sub TBChartUpdateFreqMins_Validating(ByVal sender As System.Object, ByVal e As CancelEventArgs) Handles TBChartUpdateFreqMins.Validating
         Try
@@ -253,8 +261,8 @@ Public Class SetupForm
 
     ''' <summary>
     ''' These checkbox handlers only ever enable OK. Returning a box to its stored value does not
-    ''' disable OK again. Load does not enable OK through them, because the loaded states equal the
-    ''' settings.
+    ''' disable OK again. Load does not leave OK enabled through them: the loaded states equal the
+    ''' settings, and Cloud Sensor I unchecks the boxes it lacks before Load disables OK.
     ''' </summary>
     Private Sub CBCloudiness_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CBCloudiness.CheckedChanged
         If CBCloudiness.Checked <> My.Settings.GraphCloudiness Then

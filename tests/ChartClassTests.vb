@@ -92,6 +92,14 @@ Public Class ChartClassTests
         Update(charts, "rain=1")
         Assert.Equal("It is raining or snowing.", chart.PeString.SubTitle)
         Assert.Equal(12.0F, Plotted(1).Last())
+
+        ' With nothing ticked the update still writes the image.
+        My.Settings.GraphCloudiness = False
+        My.Settings.GraphAmbientT = False
+        charts.ResetChartStyle()
+        File.Delete("chart.gif")
+        Update(charts)
+        Assert.True(File.Exists("chart.gif"))
     End Sub
 
     <Fact>

@@ -84,6 +84,8 @@ Public Class FormsTests
             Assert.True(setup.RBCloudSensor2.Checked)
             Assert.False(setup.ButtonOK.Enabled)
             Assert.True(setup.CBDaylight.Enabled)
+            setup.TBChartUpdateFreqMins.Text = "5"
+            Assert.True(setup.ButtonOK.Enabled)
 
             setup.RBCloudSensor1.Checked = True
             For Each box As CheckBox In {setup.CBDewpoint, setup.CBHumidity, setup.CBWindSpeed, setup.CBDaylight}
