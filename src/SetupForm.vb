@@ -236,10 +236,7 @@ Public Class SetupForm
     Private Sub TBChartUpdateCmd_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TBChartUpdateCmd.TextChanged
         ButtonOK.Enabled = True
     End Sub
-    ''' <summary>
-    ''' Handles TBUnsafeCmd, whatever the method name says.
-    ''' </summary>
-    Private Sub TBVCWetCmd_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TBUnsafeCmd.TextChanged
+    Private Sub TBUnsafeCmd_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TBUnsafeCmd.TextChanged
         ButtonOK.Enabled = True
     End Sub
     Private Sub ButtonTestChartUpdateCmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnTestChartUpdateCmd.Click
