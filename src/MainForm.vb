@@ -119,15 +119,15 @@ Partial Public Class MainForm
         If BWSleepCheckCancelled(bw, cChartStartupTime * 1000) Then Exit Sub
         LogEntry("Charts running.")
 
-        ' Each pass waits HistoryLengthHours * 3600 / 1333 seconds, so the history span gets about
-        ' 1333 updates; for 24 hours that is 86400 / 1333 s, which gives 64816 ms.
+        ' Each pass waits HistoryLengthHours * 3600 / cDataPoints seconds, so the history span gets
+        ' one update per chart slot; for 24 hours that is 86400 / 1333 s, which gives 64816 ms.
         Do
             ' ProgressChanged runs on the thread that started the worker (the UI thread here), so
             ' the chart and command work happen there and not on the worker.
             BWChart.ReportProgress(0)
 
             'If cancelled during sleep, do this...
-            If BWSleepCheckCancelled(bw, My.Settings.HistoryLengthHours * 3600 / 1333 * 1000) Then Exit Do
+            If BWSleepCheckCancelled(bw, My.Settings.HistoryLengthHours * 3600 / ChartClass.cDataPoints * 1000) Then Exit Do
         Loop
     End Sub
     Private Sub BWChart_ProgressChanged(ByVal sender As Object, _
