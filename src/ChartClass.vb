@@ -527,7 +527,6 @@ Public Class ChartClass
             mChart.PeData.Xii.Clear()
             mChart.PeData.Y.Clear()
             mChart.PeColor.PointColors.Clear()
-            Dim nowAsFloat As Double = New Date(2000, 1, 1).ToOADate
             For subset As Integer = 0 To mNumSubsets - 1
                 For index As Integer = 0 To cDataPoints - 1
                     mChart.PeData.Xii(subset, index) = 0

@@ -211,7 +211,7 @@ Partial Public Class MainForm
                 Try
                     ' Only used to test existence; GetProcessById throws ArgumentException when no
                     ' process has that ID, which frees the slot.
-                    Dim isRunning = Process.GetProcessById(lpid)
+                    Process.GetProcessById(lpid)
                 Catch ex As ArgumentException
                     lpid = 0
                 End Try
@@ -258,7 +258,7 @@ Partial Public Class MainForm
         'before running the update command again.
         If Not lpid = 0 Then
             Try
-                Dim p0 = Process.GetProcessById(lpid)
+                Process.GetProcessById(lpid)
             Catch ex As ArgumentException
                 lpid = 0
             End Try
